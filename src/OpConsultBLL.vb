@@ -1,0 +1,26 @@
+Namespace Cylaza.Mediware.CAS.Core
+    ''' <summary>
+    ''' A patient's out-patient visits.
+    ''' </summary>
+    Public Class OpConsultBLL
+
+        ''' <summary>
+        ''' One row: MinVisitDate and MaxVisitDate of the patient's visits, NULL when there are none.
+        ''' </summary>
+        Public Function GetTotVisitPeriod(ByVal pt_no As String) As DataTable
+            Return New ClassDbFunctions().GetDataTable("SELECT MIN(VisitDate) AS MinVisitDate, MAX(VisitDate) AS MaxVisitDate FROM OpVisit WHERE pt_no = ?", pt_no)
+        End Function
+
+        ''' <summary>
+        ''' The patient's visits from fromDate to toDate, both days included, latest first; only
+        ''' doctor DoCode's when one is given.
+        ''' </summary>
+        Public Function GetOpVisitsInGivenLimits(ByVal pt_no As String, ByVal DoCode As String, ByVal fromDate As Date, ByVal toDate As Date) As DataTable
+            Return New ClassDbFunctions().GetDataTable(
+                "SELECT v.OPN_KEY, v.VisitDate AS VISITDATE, v.VisitSlNo, d.SalutAlieas, d.DoctorName AS Doctor, d.Speciality" &
+                " FROM OpVisit v JOIN Doctor d ON d.DoCode = v.DoCode" &
+                " WHERE v.pt_no = ? AND v.DoCode = coalesce(nullif(?, ''), v.DoCode) AND v.VisitDate BETWEEN date(?) AND date(?)" &
+                " ORDER BY v.VisitDate DESC, v.VisitSlNo DESC", pt_no, DoCode, fromDate, toDate)
+        End Function
+    End Class
+End Namespace
