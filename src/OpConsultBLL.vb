@@ -22,5 +22,13 @@ Namespace Cylaza.Mediware.CAS.Core
                 " WHERE v.pt_no = ? AND v.DoCode = coalesce(nullif(?, ''), v.DoCode) AND v.VisitDate BETWEEN date(?) AND date(?)" &
                 " ORDER BY v.VisitDate DESC, v.VisitSlNo DESC", pt_no, DoCode, fromDate, toDate)
         End Function
+
+        ''' <summary>
+        ''' The visit's examination notes, empty when none are recorded.
+        ''' </summary>
+        Public Function GetExaminationNotes(ByVal opn_key As String) As String
+            Dim dt As DataTable = New ClassDbFunctions().GetDataTable("SELECT ExaminationNotes FROM OpVisit WHERE OPN_KEY = ?", opn_key)
+            Return If(dt.Rows.Count = 0, "", Convert.ToString(dt.Rows(0)(0)))
+        End Function
     End Class
 End Namespace

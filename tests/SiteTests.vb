@@ -124,6 +124,12 @@ Public Class SiteTests
     End Sub
 
     <Fact>
+    Public Sub AVisitsDetailsAreItsNotesEncoded()
+        Sql("DELETE FROM OpVisit WHERE OPN_KEY = 9001; INSERT INTO OpVisit VALUES (9001, 'T2', 'D01', '2025-01-01', 1, '<b>BP</b> & pulse');")
+        Assert.Equal("&lt;b&gt;BP&lt;/b&gt; &amp; pulse", SignInAndOpen(NewClient(), "/AjaxRequest.aspx?ReqType=EMR-LoadTreatment_Sum&opn_key=9001"))
+    End Sub
+
+    <Fact>
     Public Sub ErrorsAreLoggedAndThePageStillAnswers()
         Sql("UPDATE HospitalSettings SET EnablePACSButton = 1, PacsLink = '/pacs?id=', PacsLinkFormat = 'Format-1';")
         Dim Log As String = Path.Combine(Root, "src/App_Data/ErrorLog.txt")
