@@ -19,7 +19,6 @@ Partial Class EMR_ExaminationSummary
         objGenFun.CheckSession()
         If Not IsPostBack Then
             CallPacsLink()
-            Dim SettingsBLL As New SettingsBLL
             Dim iPeriod As Integer = 0
             ' An absent or zero defaultPeriod means the range spans the patient's whole visit
             ' history.
@@ -32,7 +31,6 @@ Partial Class EMR_ExaminationSummary
 
                 Dim dVisitFromdate As Date = Date.Now
                 Dim dVisitTodate As Date = Date.Now
-                dtVisitPeriod = New DataTable
                 dtVisitPeriod = objOpConsultBLL.GetTotVisitPeriod(Request.Item("pt_no"))
 
                 ' With no visit rows or null dates, both bounds stay at today.
@@ -67,7 +65,7 @@ Partial Class EMR_ExaminationSummary
         End If
         ' A key made of the time plus a random part keeps several blocks registered in one request
         ' from being dropped as duplicates of the same type and key.
-        ScriptManager.RegisterClientScriptBlock(CType(Me, Page), Me.GetType(), DateTime.Now.ToString("yyyyMMddHHmmss") & CType(Rnd(1500), String), Script, True)
+        ScriptManager.RegisterClientScriptBlock(Me, Me.GetType(), DateTime.Now.ToString("yyyyMMddHHmmss") & Rnd(1500), Script, True)
     End Sub
 #End Region
 
@@ -97,7 +95,7 @@ Partial Class EMR_ExaminationSummary
         Try
 
             Dim objClassFunc As New ClassDbFunctions
-            Dim VisitdataTable As New DataTable
+            Dim VisitdataTable As DataTable
             Dim objOpVisitsBLL As New OpConsultBLL
             Dim strPrescription As String = ""
             Dim fromDate As Date
@@ -128,7 +126,7 @@ Partial Class EMR_ExaminationSummary
             Dim strValue As String = ""
             For J = 0 To VisitdataTable.Rows.Count - 1
                 ' Each visit gets its own AJAX address so its details load only when asked for.
-                strPrescription = CStr("../AjaxRequest.aspx?ReqType=EMR-LoadTreatment_Sum&pt_no=" & HttpUtility.UrlEncode(Request("pt_no")) _
+                strPrescription = "../AjaxRequest.aspx?ReqType=EMR-LoadTreatment_Sum&pt_no=" & HttpUtility.UrlEncode(Request("pt_no")) _
                     & "&DoCode=" & HttpUtility.UrlEncode(Request("DoCode")) _
                     & "&opn_key=" & VisitdataTable.Rows(J).Item("OPN_KEY") _
                     & "&VisitDate=" & objClassFunc.GetDateString(CDate(VisitdataTable.Rows(J).Item("VISITDATE")), "dd/MM/yyyy") _
@@ -138,11 +136,10 @@ Partial Class EMR_ExaminationSummary
                     & "&MultiVitals=" & HttpUtility.UrlEncode(Request("MultiVitals")) _
                     & "&VisitSlNo=" & VisitdataTable.Rows(J).Item("VisitSlNo") _
                     & "&ExmSum=Y" _
-                    & "&HIDEPRESCRIPTION=" & HttpUtility.UrlEncode(Request("HIDEPRESCRIPTION")) _
-                    & "")
+                    & "&HIDEPRESCRIPTION=" & HttpUtility.UrlEncode(Request("HIDEPRESCRIPTION"))
                 ' J ties each sub-div to its row, and the visit text and address are
                 ' JavaScript-encoded because they sit inside single-quoted arguments.
-                strValue = CStr(strValue + ("CreateSubDiv('" & objClassFunc.GetDateString(CDate(VisitdataTable.Rows(J).Item("VISITDATE")), "dd/MM/yyyy") & "','" & CType(J, String) & "','" & HttpUtility.JavaScriptStringEncode(Convert.ToString(VisitdataTable.Rows(J).Item("SalutAlieas") & " " & VisitdataTable.Rows(J).Item("Doctor") & " , " & VisitdataTable.Rows(J).Item("Speciality"))) & "','" & HttpUtility.JavaScriptStringEncode(strPrescription) & "');"))
+                strValue += "CreateSubDiv('" & objClassFunc.GetDateString(CDate(VisitdataTable.Rows(J).Item("VISITDATE")), "dd/MM/yyyy") & "','" & J & "','" & HttpUtility.JavaScriptStringEncode(Convert.ToString(VisitdataTable.Rows(J).Item("SalutAlieas") & " " & VisitdataTable.Rows(J).Item("Doctor") & " , " & VisitdataTable.Rows(J).Item("Speciality"))) & "','" & HttpUtility.JavaScriptStringEncode(strPrescription) & "');"
             Next
             strValue += "CreateDynamicDiv();"
             ' With the fixed key "Script", a second registration in the same request would be
@@ -167,8 +164,7 @@ Partial Class EMR_ExaminationSummary
         'divTreatmentPacs
         Dim SettingsBLL As New SettingsBLL
         Dim bReturn As Boolean
-        Dim objclsFunctions As New ClassDbFunctions
-        Dim HospitalSettingsDto As New HospitalSettingsDto
+        Dim HospitalSettingsDto As HospitalSettingsDto
         Dim strUrl As String = ""
         Try
             HospitalSettingsDto = SettingsBLL.GetHospitalSettings
@@ -189,7 +185,6 @@ Partial Class EMR_ExaminationSummary
             End If
             bReturn = True
         Catch ex As Exception
-            Dim objGenFun As New GenFunction
             objGenFun.AddToLogFile("Method : " & MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
             bReturn = False
         End Try
