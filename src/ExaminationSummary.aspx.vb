@@ -97,7 +97,7 @@ Partial Class EMR_ExaminationSummary
             Dim objClassFunc As New ClassDbFunctions
             Dim VisitdataTable As DataTable
             Dim objOpVisitsBLL As New OpConsultBLL
-            Dim strPrescription As String = ""
+            Dim strTreatmentSumUrl As String = ""
             Dim fromDate As Date
             Dim todate As Date
             If Not (String.IsNullOrEmpty(txtFrmDate.Value.Trim)) Then
@@ -126,7 +126,7 @@ Partial Class EMR_ExaminationSummary
             Dim strValue As String = ""
             For J = 0 To VisitdataTable.Rows.Count - 1
                 ' Each visit gets its own AJAX address so its details load only when asked for.
-                strPrescription = "../AjaxRequest.aspx?ReqType=EMR-LoadTreatment_Sum&pt_no=" & HttpUtility.UrlEncode(Request("pt_no")) _
+                strTreatmentSumUrl = "../AjaxRequest.aspx?ReqType=EMR-LoadTreatment_Sum&pt_no=" & HttpUtility.UrlEncode(Request("pt_no")) _
                     & "&DoCode=" & HttpUtility.UrlEncode(Request("DoCode")) _
                     & "&opn_key=" & VisitdataTable.Rows(J).Item("OPN_KEY") _
                     & "&VisitDate=" & objClassFunc.GetDateString(CDate(VisitdataTable.Rows(J).Item("VISITDATE")), "dd/MM/yyyy") _
@@ -139,7 +139,7 @@ Partial Class EMR_ExaminationSummary
                     & "&HIDEPRESCRIPTION=" & HttpUtility.UrlEncode(Request("HIDEPRESCRIPTION"))
                 ' J ties each sub-div to its row, and the visit text and address are
                 ' JavaScript-encoded because they sit inside single-quoted arguments.
-                strValue += "CreateSubDiv('" & objClassFunc.GetDateString(CDate(VisitdataTable.Rows(J).Item("VISITDATE")), "dd/MM/yyyy") & "','" & J & "','" & HttpUtility.JavaScriptStringEncode(Convert.ToString(VisitdataTable.Rows(J).Item("SalutAlieas") & " " & VisitdataTable.Rows(J).Item("Doctor") & " , " & VisitdataTable.Rows(J).Item("Speciality"))) & "','" & HttpUtility.JavaScriptStringEncode(strPrescription) & "');"
+                strValue += "CreateSubDiv('" & objClassFunc.GetDateString(CDate(VisitdataTable.Rows(J).Item("VISITDATE")), "dd/MM/yyyy") & "','" & J & "','" & HttpUtility.JavaScriptStringEncode(Convert.ToString(VisitdataTable.Rows(J).Item("SalutAlieas") & " " & VisitdataTable.Rows(J).Item("Doctor") & " , " & VisitdataTable.Rows(J).Item("Speciality"))) & "','" & HttpUtility.JavaScriptStringEncode(strTreatmentSumUrl) & "');"
             Next
             strValue += "CreateDynamicDiv();"
             ' With the fixed key "Script", a second registration in the same request would be
